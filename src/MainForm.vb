@@ -173,6 +173,10 @@ Public Class MainForm
 
         End If
       Next
+
+      If LineNumber > 0 And Not HasDismantleHours Then
+        Log("Error: Estimate line " & LineNumber & " ELS DISHRS (Dish Detach & Reset) also requires ELS DISHA (Dish Alignment)")
+      End If
     End If
 
     ' Second pass over this level: only GROUP children are checked and recursed into.
@@ -249,6 +253,12 @@ Public Class MainForm
       ElseIf xf.CompanyHeaderName = "Auto-Owners Insurance Company" Then
         bIsAutoOwners = True
         Log("Error: Use ""Auto Owners Insurance"" profile for company """ + xf.CompanyHeaderName + """")
+      ElseIf xf.Profile <> "5L" Then
+        Log("Warning: Profile should be 'Carrier'")
+      End If
+
+      If Unescape(xf.CompanyHeaderInfo).Split(Chr(13)).Length > 4 Then
+        Log("Warning: Company header Info section is longer than 4 lines.  This sometimes causes the Photo Sheet to print only 1 per page.  Make sure you don't repeat the company name and make sure there are no blank lines at the end of the header.")
       End If
 
       ' Xactimate O&P information'
