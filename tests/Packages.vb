@@ -49,6 +49,25 @@ Module Packages
     Next
   End Sub
 
+  ' An estimate line for the price list item Id; Attributes, written with single quotes, go on its
+  ' SUMMARY_REF.
+  Function Line(Id As String, LineNum As Integer, Optional Attributes As String = "") As String
+    Return "<ITEM><SUMMARY_REF sumRef='" & Id & "' lineNum='" & LineNum & "' " & Attributes & " /></ITEM>"
+  End Function
+
+  Function Items(ParamArray Lines() As String) As String
+    Return "<ITEMS>" + String.Join("", Lines) + "</ITEMS>"
+  End Function
+
+  Function Group(Desc As String, ParamArray Children() As String) As String
+    Return "<GROUP desc='" + Desc + "'>" + String.Join("", Children) + "</GROUP>"
+  End Function
+
+  ' Replaces all that the estimate's top group holds.
+  Function Estimate(ParamArray Children() As String) As Action(Of XmlDocument)
+    Return Sub(d) d.SelectSingleNode("/XACTDOC/GROUP").InnerXml = String.Join("", Children)
+  End Function
+
   Function Zip(EntryName As String, Data As Byte()) As Byte()
     Dim m As New MemoryStream
     Using z As New ZipArchive(m, ZipArchiveMode.Create, True)
