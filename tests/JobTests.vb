@@ -61,8 +61,8 @@ Public Class JobTests
   <Fact>
   Public Sub DragOfFilesIsAcceptedAndDragOfTextRefused()
     Using f As New DropForm
-      Assert.Equal(DragDropEffects.All, f.Enter(New DataObject(DataFormats.FileDrop, {"estimate.zip"})))
-      Assert.Equal(DragDropEffects.None, f.Enter(New DataObject(DataFormats.Text, "estimate.zip")))
+      Assert.Equal(DragDropEffects.All, f.DragEnterWith(New DataObject(DataFormats.FileDrop, {"estimate.zip"})))
+      Assert.Equal(DragDropEffects.None, f.DragEnterWith(New DataObject(DataFormats.Text, "estimate.zip")))
     End Using
   End Sub
 End Class

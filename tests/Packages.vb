@@ -18,7 +18,7 @@ Public Class DropForm
     Return Controls("ResultsTextBox").Text
   End Function
 
-  Public Function Enter(Data As DataObject) As DragDropEffects
+  Public Function DragEnterWith(Data As DataObject) As DragDropEffects
     Dim e As New DragEventArgs(Data, 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
     OnDragEnter(e)
     Return e.Effect
