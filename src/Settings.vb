@@ -17,11 +17,14 @@ Module Settings
     End Function
 
     Public Sub SetPassword(ByVal Value As String)
-        Registry.SetValue(RegKey & "\Settings", "Password", Value)
+        ' The password is stored encrypted for the current Windows account, never as clear text.
+        Registry.SetValue(RegKey & "\Settings", "Password", Convert.ToBase64String(ProtectedData.Protect(Text.Encoding.UTF8.GetBytes(Value), Nothing, DataProtectionScope.CurrentUser)))
     End Sub
 
     Public Function GetPassword() As String
-        Return Registry.GetValue(RegKey & "\Settings", "Password", "")
+        Dim Value As String = Registry.GetValue(RegKey & "\Settings", "Password", "")
+        If String.IsNullOrEmpty(Value) Then Return Value
+        Return Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(Value), Nothing, DataProtectionScope.CurrentUser))
     End Function
 
     Public Sub SetPassive(ByVal Value As Boolean)
