@@ -608,11 +608,11 @@ Public Class MainForm
       ' Look for the name of the requested assembly among the references,
       ' and load it from the installation folder. 
       If (strAssmbName.FullName.Substring(0, strAssmbName.FullName.IndexOf(",")) = _
-          args.Name.Substring(0, args.Name.IndexOf(","))) Then
+          args.Name.Split(","c)(0)) Then
 
         ' The file name is the simple name plus ".dll", with version and culture dropped.
         Dim strTempAssmbPath As String = "C:\Program Files (x86)\Xactware\Xactimate28\CORE\" & _
-            args.Name.Substring(0, args.Name.IndexOf(",")) + ".dll"
+            args.Name.Split(","c)(0) + ".dll"
 
         ' Load the assembly from the specified path.
         Dim MyAssembly As Assembly = Assembly.LoadFrom(strTempAssmbPath)

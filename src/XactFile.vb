@@ -19,20 +19,26 @@ Public Class XactFile
         TmpFolderName = System.IO.Path.GetTempFileName
         System.IO.File.Delete(TmpFolderName)
         System.IO.Directory.CreateDirectory(TmpFolderName)
-        ZipFile.ExtractToDirectory(FileName, TmpFolderName)
-        Dim XactDocZipXmlFileName As String = Path.Combine(TmpFolderName, "XACTDOC.ZIPXML")
-        If System.IO.File.Exists(XactDocZipXmlFileName) Then
-            Dim XactDocZipFileName As String = Path.Combine(TmpFolderName, "XACTDOC.ZIP")
-            ' The package holds XACTDOC.ZIPXML, which is decrypted to XACTDOC.ZIP and then
-            ' unzipped.
-            ESXCLib.ESXCLib.DecryptToFile(XactDocZipXmlFileName, XactDocZipFileName)
-            ' ExtractToDirectory does not overwrite existing files, so the inner archive must not
-            ' contain a name already extracted from the outer package.
-            ZipFile.ExtractToDirectory(XactDocZipFileName, TmpFolderName)
-        End If
-        xmlDoc = New XmlDocument
-        ' The whole document is loaded into memory, so the properties still work after Close.
-        xmlDoc.Load(Path.Combine(TmpFolderName, "XACTDOC.XML"))
+        Try
+            ZipFile.ExtractToDirectory(FileName, TmpFolderName)
+            Dim XactDocZipXmlFileName As String = Path.Combine(TmpFolderName, "XACTDOC.ZIPXML")
+            If System.IO.File.Exists(XactDocZipXmlFileName) Then
+                Dim XactDocZipFileName As String = Path.Combine(TmpFolderName, "XACTDOC.ZIP")
+                ' The package holds XACTDOC.ZIPXML, which is decrypted to XACTDOC.ZIP and then
+                ' unzipped.
+                ESXCLib.ESXCLib.DecryptToFile(XactDocZipXmlFileName, XactDocZipFileName)
+                ' ExtractToDirectory does not overwrite existing files, so the inner archive must not
+                ' contain a name already extracted from the outer package.
+                ZipFile.ExtractToDirectory(XactDocZipFileName, TmpFolderName)
+            End If
+            xmlDoc = New XmlDocument
+            ' The whole document is loaded into memory, so the properties still work after Close.
+            xmlDoc.Load(Path.Combine(TmpFolderName, "XACTDOC.XML"))
+        Catch
+            ' No instance exists on which Close could be called, so the folder is removed here.
+            System.IO.Directory.Delete(TmpFolderName, True)
+            Throw
+        End Try
     End Sub
 
     Public Sub Close()
