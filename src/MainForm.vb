@@ -41,8 +41,8 @@ Public Class MainForm
     Dim Items = Estimate.Item("ITEMS")
     If Items IsNot Nothing Then
 
-      Dim LineNumber As Integer = 0
-      Dim HasDismantleHours As Boolean = False
+      Dim DishResetLine As Integer = 0
+      Dim HasDishAlignment As Boolean = False
       For Each i In Items.ChildNodes
         ' Only item children that have a SUMMARY_REF are checked or counted. Other children, such
         ' as notes, leave Line unchanged.
@@ -154,11 +154,11 @@ Public Class MainForm
 
           ' Automatic Roof Waste
           If he.GetAttribute("cat") = "ELS" And he.GetAttribute("sel") = "DISHRS" Then
-            LineNumber = CInt(se.GetAttribute("lineNum"))
+            DishResetLine = CInt(se.GetAttribute("lineNum"))
           End If
 
           If he.GetAttribute("cat") = "ELS" And he.GetAttribute("sel") = "DISHA" Then
-            HasDismantleHours = True
+            HasDishAlignment = True
           End If
 
 
@@ -174,8 +174,8 @@ Public Class MainForm
         End If
       Next
 
-      If LineNumber > 0 And Not HasDismantleHours Then
-        Log("Error: Estimate line " & LineNumber & " ELS DISHRS (Dish Detach & Reset) also requires ELS DISHA (Dish Alignment)")
+      If DishResetLine > 0 And Not HasDishAlignment Then
+        Log("Error: Estimate line " & DishResetLine & " ELS DISHRS (Dish Detach & Reset) also requires ELS DISHA (Dish Alignment)")
       End If
     End If
 
