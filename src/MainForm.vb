@@ -47,11 +47,11 @@ Public Class MainForm
         ' Only item children that have a SUMMARY_REF are checked or counted. Other children, such
         ' as notes, leave Line unchanged.
         Dim se As XmlElement = i("SUMMARY_REF")
-        Dim he As XmlElement
-        Dim la As XmlElement
+        Dim ItemEl As XmlElement
+        Dim ActivityEl As XmlElement
         If se IsNot Nothing Then
-          he = xf.RefItemElement(se.GetAttribute("sumRef"))
-          la = he.Item("SUM_ACTIVITIES")("SUM_ACTIVITY")
+          ItemEl = xf.RefItemElement(se.GetAttribute("sumRef"))
+          ActivityEl = ItemEl.Item("SUM_ACTIVITIES")("SUM_ACTIVITY")
 
           ' Line is incremented before the compare, so the first item must carry lineNum 1. For
           ' example, lineNums 1, 2, 4 compare the third item's count of 3 against 4 and flag a
@@ -63,8 +63,8 @@ Public Class MainForm
 
           ' Category and selector are joined with no separator. For example, "DMO" + "TREEHR"
           ' gives "DMOTREEHR", the form the XactCodes keys and the comparisons below use.
-          Dim CodeKey As String = he.GetAttribute("cat") + he.GetAttribute("sel")
-          If InStr(he.GetAttribute("desc"), "Minimum") <> 0 Then
+          Dim CodeKey As String = ItemEl.GetAttribute("cat") + ItemEl.GetAttribute("sel")
+          If InStr(ItemEl.GetAttribute("desc"), "Minimum") <> 0 Then
             Log("Error: Estimate line " + se.GetAttribute("lineNum") + " " + CodeKey + ", Minimum charges should not be used.  Replace with a corresponding number of labor hours and add any necessary material or equipment.")
           End If
 
@@ -73,7 +73,7 @@ Public Class MainForm
           End If
 
           If CodeKey = "DMOTREEHR" Then
-            Dim cov As XmlElement = xf.CoverageElement("COV" + he.GetAttribute("coverage"))
+            Dim cov As XmlElement = xf.CoverageElement("COV" + ItemEl.GetAttribute("coverage"))
             If InStr(cov.GetAttribute("covName"), "Tree Debris") = 0 Then Log("Error: Estimate line " + se.GetAttribute("lineNum") + " " + CodeKey + " contains disposal costs. If this is to remove from a structure use DMOTREELHR instead.  Otherwise, this should be tied to ""Tree Debris"" coverage.")
             ' Inside the recursion, Estimate is the group being reviewed, so this tests the name
             ' of the item's own group, ignoring case.
@@ -104,27 +104,27 @@ Public Class MainForm
           If se.GetAttribute("age") = "" OrElse CDbl(se.GetAttribute("age")) = 0 Then
             ' An empty age and an age of 0 are treated alike. They warn only for items with a life
             ' expectancy, or for USR MISC.
-            If he.GetAttribute("lifeExpectancy") <> "" Or (he.GetAttribute("cat") = "USR" And he.GetAttribute("sel") = "MISC") Then
+            If ItemEl.GetAttribute("lifeExpectancy") <> "" Or (ItemEl.GetAttribute("cat") = "USR" And ItemEl.GetAttribute("sel") = "MISC") Then
               Log("Warning: Estimate line " + se.GetAttribute("lineNum") + " age not specified")
             End If
           End If
 
-          If he.GetAttribute("cat") = "USR" And he.GetAttribute("sel") = "MISC" Then
+          If ItemEl.GetAttribute("cat") = "USR" And ItemEl.GetAttribute("sel") = "MISC" Then
             If se.GetAttribute("depType") = "A" Then
               Log("Warning: Estimate line " + se.GetAttribute("lineNum") + " USR MISC can not be depreciated by age.  If depreciation is applicable change depreciation type to percent or amount.")
             End If
-          ElseIf he.GetAttribute("sel") = "BIDITM" Then
+          ElseIf ItemEl.GetAttribute("sel") = "BIDITM" Then
             If se.GetAttribute("depType") = "A" Then
               Log("Warning: Estimate line " + se.GetAttribute("lineNum") + " BIDITEM can not be depreciated by age.  If depreciation is applicable change depreciation type to percent or amount.")
             End If
-          ElseIf he.GetAttribute("cat") = "ELS" And he.GetAttribute("sel") = "DISHA" Then
+          ElseIf ItemEl.GetAttribute("cat") = "ELS" And ItemEl.GetAttribute("sel") = "DISHA" Then
             If se.GetAttribute("depType") <> "P" OrElse se.GetAttribute("dep") <> "100" Then
               Log("Warning: Estimate line " + se.GetAttribute("lineNum") + " ELS DISHA should be depreciated by percent at 100% (Payable as incurred)")
             End If
           Else
             ' Items with a life expectancy must use age depreciation. The one allowed exception is
             ' percent at 100.
-            If se.GetAttribute("depType") <> "A" And he.GetAttribute("lifeExpectancy") <> "" Then
+            If se.GetAttribute("depType") <> "A" And ItemEl.GetAttribute("lifeExpectancy") <> "" Then
               If se.GetAttribute("depType") <> "P" Or se.GetAttribute("dep") <> "100" Then
                 Log("Error: Estimate line " + se.GetAttribute("lineNum") + " change depreciation type to age")
               End If
@@ -145,7 +145,7 @@ Public Class MainForm
           ' overhead or profit is above zero.
           If (xf.ParamOverhead <> "" AndAlso CDbl(xf.ParamOverhead) > 0) Or (xf.ParamProfit <> "" AndAlso CDbl(xf.ParamProfit) > 0) Then
             ' O&P section
-            If he.GetAttribute("cat") = "USR" And he.GetAttribute("sel") = "MISC" Then
+            If ItemEl.GetAttribute("cat") = "USR" And ItemEl.GetAttribute("sel") = "MISC" Then
               If se.GetAttribute("nonOP") <> "1" Then
                 Log("Warning: Estimate line " + se.GetAttribute("lineNum") + " USER MISC item should probably be excluded from O&P")
               End If
@@ -153,11 +153,11 @@ Public Class MainForm
           End If
 
           ' Automatic Roof Waste
-          If he.GetAttribute("cat") = "ELS" And he.GetAttribute("sel") = "DISHRS" Then
+          If ItemEl.GetAttribute("cat") = "ELS" And ItemEl.GetAttribute("sel") = "DISHRS" Then
             DishResetLine = CInt(se.GetAttribute("lineNum"))
           End If
 
-          If he.GetAttribute("cat") = "ELS" And he.GetAttribute("sel") = "DISHA" Then
+          If ItemEl.GetAttribute("cat") = "ELS" And ItemEl.GetAttribute("sel") = "DISHA" Then
             HasDishAlignment = True
           End If
 
@@ -488,11 +488,11 @@ Public Class MainForm
           ' imgOrder must run 1, 2, 3... in element order. CDbl throws on an empty value.
           If CDbl(el.GetAttribute("imgOrder")) <> LineNumber Then NeedResequence = True
           If InStr(el.GetAttribute("type"), "Claim Process", CompareMethod.Text) > 0 Then HasClaimProcessLetter = True
-          Dim ehText As XmlElement = el.Item("DESC")
-          If ehText Is Nothing Then
+          Dim DescEl As XmlElement = el.Item("DESC")
+          If DescEl Is Nothing Then
             Log("Warning: Photo " + el.GetAttribute("imgOrder") + " has no description")
           Else
-            If InStr(ehText.InnerText, "Claim Process", CompareMethod.Text) > 0 Then HasClaimProcessLetter = True
+            If InStr(DescEl.InnerText, "Claim Process", CompareMethod.Text) > 0 Then HasClaimProcessLetter = True
           End If
         Next
       End If
