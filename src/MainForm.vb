@@ -401,7 +401,7 @@ Public Class MainForm
               If se.GetAttribute("name") = "Default Print View" Then
                 ' displayFlags is tested as a bit mask. For example, 4097 has bit 4096 set and
                 ' warns, while 4095 does not.
-                If (CLng(se.GetAttribute("displayFlags")) And 4096) <> 0 Then
+                If (CLng(se.GetAttribute("displayFlags")) And XactFile.SketchPrintFlag.HideAnnotations) <> 0 Then
                   Log("Warning: Sketch '" + doc.GetAttribute("name") +
                       "' Print | Estimate Reports | Sketch | Edit Default View | 'Annotations' should be checked")
                 End If
